@@ -76,7 +76,7 @@ Public Class ClsRegionalLangImport
 
     ''' <summary>
     ''' The COM helper is created before the connection, and the transaction is stored in the shared
-    ''' Transaction_Obj. Failures are only logged, which leaves Transaction_Obj as Nothing.
+    ''' Transaction_Obj. Gives True once they are made; a failure is logged and gives False.
     ''' </summary>
     Public Function getconnection() As Boolean
         Try
@@ -85,6 +85,7 @@ Public Class ClsRegionalLangImport
             common_connection.initializeConnectionObject(product_name)
             connection = New classConnection(product_databasename)
             Transaction_Obj = connection.BeginTransaction
+            Return True
         Catch ex As Exception
             WriteErrorLog(ex.Message)
         End Try
@@ -119,6 +120,7 @@ Public Class ClsRegionalLangImport
             If vbEPTDll Is Nothing Then
                 vbEPTDll = CreateObject("PrePrint.ClsPrePrinting")
             End If
+            Return True
         Catch ex As Exception
             WriteErrorLog(ex.ToString, False, "", "CreatePreprintDll")
         End Try
