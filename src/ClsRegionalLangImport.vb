@@ -92,7 +92,8 @@ Public Class ClsRegionalLangImport
     End Function
 
     ''' <summary>
-    ''' The connection is closed after a commit. If the commit throws, a rollback is tried instead.
+    ''' The connection is closed after a commit, and the function gives True. If the commit throws, a
+    ''' rollback is tried instead, the error is logged and the function gives False.
     ''' </summary>
     Public Function CommitTransaction()
         Try
@@ -100,18 +101,30 @@ Public Class ClsRegionalLangImport
                 connection.CommitTransaction(Transaction_Obj)
             End If
             connection.closeConnection()
+            Return True
         Catch ex As Exception
             If Not Transaction_Obj Is Nothing Then
                 RevertTransaction()
             End If
+            WriteErrorLog(ex.Message)
+            Return False
         End Try
     End Function
 
+    ''' <summary>
+    ''' The transaction is dropped once rolled back, so a later CommitTransaction has nothing to commit.
+    ''' A rollback that fails, as on a lost connection, is logged.
+    ''' </summary>
     Public Function RevertTransaction()
-        If Not Transaction_Obj Is Nothing Then
-            connection.RollbackTransaction(Transaction_Obj)
-        End If
-        connection.closeConnection()
+        Try
+            If Not Transaction_Obj Is Nothing Then
+                connection.RollbackTransaction(Transaction_Obj)
+                Transaction_Obj = Nothing
+            End If
+            connection.closeConnection()
+        Catch ex As Exception
+            WriteErrorLog(ex.Message)
+        End Try
     End Function
 
     Public Function CreatePreprintDll() As Boolean

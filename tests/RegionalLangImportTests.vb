@@ -69,8 +69,21 @@ Public Class RegionalLangImportTests
         Dim import = NewImport("no_such_table")
         Assert.True(import.getconnection())
         Assert.False(import.generateInsert_query())
+        import.CommitTransaction() ' as a caller may after a failed import: nothing is left to commit
         Assert.Empty(ImportedRows())
         Assert.Contains("Table '" & SourceDatabase & ".no_such_table' doesn't exist", File.ReadAllText(LogPath))
+    End Sub
+
+    <Fact>
+    Public Sub FailedCommitGivesFalseAndIsLogged()
+        Dim import = NewImport("item_names")
+        Assert.True(import.getconnection())
+        Assert.True(import.generateInsert_query())
+        ' The import's connection is lost before the commit.
+        Execute("kill @id", New MySqlParameter("@id", CLng(Execute("select cast(id as char) from information_schema.processlist where db = @db", New MySqlParameter("@db", ProductDatabase))(0))))
+        Assert.False(import.CommitTransaction())
+        Assert.Empty(ImportedRows())
+        Assert.Contains("Failed to read the result set", File.ReadAllText(LogPath))
     End Sub
 
     <Fact>
