@@ -50,7 +50,7 @@ Public Class RegionalLangImportTests
         Dim import = NewImport("item_names")
         Assert.True(import.getconnection())
         Assert.True(import.generateInsert_query())
-        import.CommitTransaction()
+        Assert.True(import.CommitTransaction())
         Assert.Equal({"IT002|O'Neil Syrup| ||Hindi", "IT001|Paracetamol|பால்|0BAA0BBE0BB20BCD|Tamil", "|Unknown Item|अज्ञात|0905091C094D091E093E0924|Hindi"},
                      ImportedRows())
     End Sub
