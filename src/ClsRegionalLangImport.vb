@@ -22,7 +22,6 @@ Public Class ClsRegionalLangImport
     Public Function generateInsert_query() As Boolean
         Dim unicode_list As DataTable
         Dim value1 As String = ""
-        Dim regional_language As String = ""
         Dim hex_code As String = ""
         Dim item_code As String = ""
         Dim query As String = ""
@@ -30,7 +29,7 @@ Public Class ClsRegionalLangImport
         Try
             ' The source database and table names are joined in as given, so both properties must
             ' be set before this call. The read runs on the same transaction as the inserts.
-            unicode_list = connection.GetDataTable("select Item_Name,Item_Name_In_Regional_Lang,Regional_Language_Name from " + sourcedatabasename + ".." + tablename + "", Transaction_Obj)
+            unicode_list = connection.GetDataTable("select Item_Name,Item_Name_In_Regional_Lang,Regional_Language_Name from " + sourcedatabasename + ".." + tablename, Transaction_Obj)
             If (unicode_list.Rows.Count > 0) Then
                 For Each eachRow In unicode_list.Rows
                     ' Reset on every row so a blank regional name cannot reuse the previous row's
@@ -44,7 +43,6 @@ Public Class ClsRegionalLangImport
                         value1 = vbEPTDll.getUNI8Format(eachRow("Item_Name_In_Regional_Lang").ToString)
                     End If
 
-                    regional_language = eachRow("Regional_Language_Name").ToString
                     query = ""
                     ' The item code is matched on the exact item name. Quotes are doubled, so
                     ' O'Neil is sent as O''Neil.
