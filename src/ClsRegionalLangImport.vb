@@ -21,7 +21,7 @@ Public Class ClsRegionalLangImport
 
     Public Function generateInsert_query() As Boolean
         Dim unicode_list As DataTable
-        Dim value1 As String = ""
+        Dim uni8_format As String = ""
         Dim hex_code As String = ""
         Dim item_code As String = ""
         Dim query As String = ""
@@ -35,12 +35,12 @@ Public Class ClsRegionalLangImport
                     ' Reset on every row so a blank regional name cannot reuse the previous row's
                     ' hex code.
                     hex_code = ""
-                    value1 = ""
+                    uni8_format = ""
                     ' Blank or whitespace-only regional names skip the COM calls, but the row is
                     ' still inserted with an empty hex code.
                     If Not eachRow("Item_Name_In_Regional_Lang").ToString.Trim.Equals("") Then
                         hex_code = vbEPTDll.getHexCode(eachRow("Item_Name_In_Regional_Lang").ToString)
-                        value1 = vbEPTDll.getUNI8Format(eachRow("Item_Name_In_Regional_Lang").ToString)
+                        uni8_format = vbEPTDll.getUNI8Format(eachRow("Item_Name_In_Regional_Lang").ToString)
                     End If
 
                     query = ""
