@@ -23,7 +23,7 @@ Module Modfunction
                     logMsg.AppendLine("Date : " & My.Computer.Clock.LocalTime.ToString)
                     If isError Then
                         ' Only error entries record the form and procedure names.
-                        logMsg.AppendLine("Form/Module :" & Formname & Chr(13) & Chr(10) & "Procedure/Function : " & methodname)
+                        logMsg.AppendLine("Form/Module :" & Formname & vbCrLf & "Procedure/Function : " & methodname)
                     End If
                     logMsg.AppendLine(Msg)
                     logMsg.AppendLine("*********************************************************")
